@@ -103,10 +103,10 @@ Public Class Learn
                 w.Write(TempNode.PN)
                 w.Write(TempNode.SP)
                 w.Write(TempNode.StepVal)
-                For Each Val In TempNode.Score
+                For Each Val As Short In TempNode.Score
                     w.Write(Val)
                 Next
-                For Each Val In TempNode.PT
+                For Each Val As UShort In TempNode.PT
                     w.Write(Val)
                 Next
 
@@ -170,10 +170,10 @@ Public Class Learn
                 w.Write(TempNodeMsg.PN)
                 w.Write(TempNodeMsg.SP)
                 w.Write(TempNodeMsg.StepVal)
-                For Each Val In TempNodeMsg.Score
+                For Each Val As Short In TempNodeMsg.Score
                     w.Write(Val)
                 Next
-                For Each Val In TempNodeMsg.PT
+                For Each Val As UShort In TempNodeMsg.PT
                     w.Write(Val)
                 Next
                 Exit For

@@ -22,8 +22,8 @@ Public Class LearnBest
     Public Shared Sub GenWeight(ByRef lstNodeMsgB As List(Of NodeMsg), ByRef lstNodeMsgW As List(Of NodeMsg))
         Dim TempNode As New List(Of NodeMsg)
         Dim TempNodeMsg As NodeMsg
-        Dim fsB As New FileStream(Application.StartupPath & "weightB1", FileMode.OpenOrCreate, IO.FileAccess.Read)
-        Dim fsW As New FileStream(Application.StartupPath & "weightW1", FileMode.OpenOrCreate, IO.FileAccess.Read)
+        Dim fsB As New FileStream(Application.StartupPath & "\weightB1", FileMode.OpenOrCreate, IO.FileAccess.Read)
+        Dim fsW As New FileStream(Application.StartupPath & "\weightW1", FileMode.OpenOrCreate, IO.FileAccess.Read)
 
         Dim rB As New BinaryReader(fsB)
         Dim rW As New BinaryReader(fsW)
@@ -120,9 +120,9 @@ Public Class LearnBest
     Private Shared Sub ReNewNodeMsg(ByVal index As Long, ByRef lstNode As List(Of NodeMsg), ByVal result As Byte, LearnStep As Byte)
         Dim fs As Object
         If LearnStep Mod 2 = 0 Then
-            fs = New FileStream(Application.StartupPath + "weightB1", FileMode.OpenOrCreate, IO.FileAccess.Write)
+            fs = New FileStream(Application.StartupPath + "\weightB1", FileMode.OpenOrCreate, IO.FileAccess.Write)
         Else
-            fs = New FileStream(Application.StartupPath + "weightW1", FileMode.OpenOrCreate, IO.FileAccess.Write)
+            fs = New FileStream(Application.StartupPath + "\weightW1", FileMode.OpenOrCreate, IO.FileAccess.Write)
         End If
         Dim w As New BinaryWriter(fs)
         Dim TempNodeMsg As NodeMsg
@@ -184,10 +184,10 @@ Public Class LearnBest
         '48 = 8(zob64)+8个byte value+8个score(short)+8个PT(ushort)
         w.Write(TempNodeMsg.Zob)
         w.Write(TempNodeMsg.StepVal)
-        For Each Val In TempNodeMsg.Score
+        For Each Val As Short In TempNodeMsg.Score
             w.Write(Val)
         Next
-        For Each Val In TempNodeMsg.PT
+        For Each Val As UShort In TempNodeMsg.PT
             w.Write(Val)
         Next
         w.Close()
@@ -206,9 +206,9 @@ Public Class LearnBest
         Dim fs As Object
         Dim TempNodeMsg As NodeMsg
         If LearnStep Mod 2 = 0 Then
-            fs = New FileStream(Application.StartupPath + "weightB1", FileMode.Append, IO.FileAccess.Write)
+            fs = New FileStream(Application.StartupPath + "\weightB1", FileMode.Append, IO.FileAccess.Write)
         Else
-            fs = New FileStream(Application.StartupPath + "weightW1", FileMode.Append, IO.FileAccess.Write)
+            fs = New FileStream(Application.StartupPath + "\weightW1", FileMode.Append, IO.FileAccess.Write)
         End If
 
         Dim w As New BinaryWriter(fs)
@@ -227,10 +227,10 @@ Public Class LearnBest
             lstNode.Add(TempNodeMsg)
             w.Write(TempNodeMsg.Zob)
             w.Write(TempNodeMsg.StepVal)
-            For Each Val In TempNodeMsg.Score
+            For Each Val As Short In TempNodeMsg.Score
                 w.Write(Val)
             Next
-            For Each Val In TempNodeMsg.PT
+            For Each Val As UShort In TempNodeMsg.PT
                 w.Write(Val)
             Next
         End If
@@ -267,7 +267,7 @@ Public Class ZobTable
     End Sub
     Public Sub ReadZobTable()
         ' FileMode.Open means a missing ZobTable.txt makes the constructor throw.
-        Dim fs As New FileStream(Application.StartupPath & "ZobTable.txt", FileMode.Open, IO.FileAccess.Read)
+        Dim fs As New FileStream(Application.StartupPath & "\ZobTable.txt", FileMode.Open, IO.FileAccess.Read)
         Dim w As New BinaryReader(fs)
         Dim oneZob As New ZobState
         Me.lstZobTable = New List(Of ZobState)

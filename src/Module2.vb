@@ -103,6 +103,7 @@ Module Module2
 
 #Region "窗体控件与棋盘的消息传递"
     Public Delegate Sub Wt1(str1 As String)
+    Public Delegate Sub wt(i As Short, m As Short, n As Short)
 #End Region
 
 End Module

@@ -8,7 +8,7 @@ Public Class PosFiles
     Public Shared Sub SavePosFiles()
         If Not cb19.IsStart Then
             My.Computer.FileSystem.WriteAllText(Application.StartupPath & "\PosFiles.txt", vbCrLf & DateTime.Now & "%", True)
-            For Each Val In cb19.GetStepVals
+            For Each Val As Short In cb19.GetStepVals
                 My.Computer.FileSystem.WriteAllText(Application.StartupPath & "\PosFiles.txt", Val.ToString & "%", True)
             Next Val
         End If
