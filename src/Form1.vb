@@ -131,6 +131,7 @@ Public Class Form1
         btnStart.Enabled = True
         IsReplay = False
         MyZob = MyTable.IniZob
+        ReDim Pos(14, 14)
     End Sub
 
     Private Sub btnReplay_Click(sender As Object, e As EventArgs) Handles btnReplay.Click
