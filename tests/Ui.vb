@@ -1,9 +1,10 @@
 ' The program's window for the tests: one Form1, shown once on a thread of its own that runs its
 ' message loop, as the program's start does. Tests act on it through Invoke, as a user would.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+<Assembly: AssemblyFixture(GetType(Ui.Window))>
 
 Module Ui
-    Private form As Form1
+    Private form As Form1, uiThread As Thread
     Private ReadOnly Dir As String = AppDomain.CurrentDomain.BaseDirectory
     ' A weightB1 record that is on disk before the window loads.
     Public Const SeedZob As Long = 1234567890123
@@ -17,12 +18,12 @@ Module Ui
                 w.Write(SeedZob) : w.Write(New Byte(39) {})
             End Using
             Dim shown As New ManualResetEventSlim
-            Dim t As New Thread(Sub()
+            uiThread = New Thread(Sub()
                                     form = New Form1
                                     AddHandler form.Shown, Sub() shown.Set()
                                     Application.Run(form)
                                 End Sub) With {.IsBackground = True}
-            t.Start()
+            uiThread.Start()
             Assert.True(shown.Wait(60000), "the window did not open")
         End If
         Return form
@@ -65,10 +66,31 @@ Module Ui
         Loop
     End Sub
 
+    ' Ends a game between the computers as a win does, then waits for the move in flight.
+    Sub StopComputers()
+        IsPCPKMode = False
+        Dim quiet = 0, last = -1
+        Do Until quiet >= 10
+            Thread.Sleep(100)
+            If IsPcThinking OrElse cb19.Steps <> last Then quiet = 0 Else quiet += 1
+            last = cb19.Steps
+        Loop
+    End Sub
+
     ' Plays the cells in turn, black first; each (m, n) pair is one stone.
     Sub Play(ParamArray cells As Integer())
         For i = 0 To cells.Length - 1 Step 2
             Click(cells(i), cells(i + 1))
         Next
     End Sub
+
+    ' Closes the window when the tests are done, so its thread ends with its message loop.
+    Class Window
+        Implements IDisposable
+        Sub Dispose() Implements IDisposable.Dispose
+            If form Is Nothing Then Return
+            form.BeginInvoke(Sub() form.Close())
+            uiThread.Join(30000)
+        End Sub
+    End Class
 End Module
