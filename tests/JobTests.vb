@@ -154,12 +154,14 @@ Public Class JobTests
     Sub Save_AppendsTheEndedGameAndListsItFirst()
         BlackWins(2)
         Dim f = Main()
-        Dim before = Read(Function() f.BoxPos.Items.Count)
+        Dim saved = Function() File.ReadAllLines(FilePath("PosFiles.txt")).Where(Function(l) l <> "").ToList()
+        Dim before = saved().Count
         Run(Sub() f.SaveButton.PerformClick())
+        Assert.Equal(before + 1, saved().Count)
         Assert.Equal(before + 1, Read(Function() f.BoxPos.Items.Count))
-        Dim last = File.ReadAllLines(FilePath("PosFiles.txt")).Last().Split("%"c)
-        Assert.Equal(Read(Function() f.BoxPos.Items(0)), last(0))
-        Assert.Equal({"107", "122", "108"}, last.Skip(1).Take(3))
+        Dim game = saved().Last().Split("%"c)
+        Assert.Equal(Read(Function() f.BoxPos.Items(0)), game(0))
+        Assert.Equal({"107", "122", "108"}, game.Skip(1).Take(3))
     End Sub
 
     <Fact>
@@ -180,7 +182,7 @@ Public Class JobTests
         BlackWins(3)
         Dim f = Main()
         Run(Sub() f.SaveButton.PerformClick())
-        f.BeginInvoke(Sub() f.DelBtn.PerformClick())
+        Dim asked = f.BeginInvoke(New MethodInvoker(Sub() f.DelBtn.PerformClick()))
         Dim yes As Button = Nothing
         Dim limit = Date.Now.AddSeconds(30)
         Do While yes Is Nothing
@@ -190,6 +192,7 @@ Public Class JobTests
                 SelectMany(Function(x) x.Controls.OfType(Of Button)).FirstOrDefault(Function(b) b.Text = "Yes"))
         Loop
         Run(Sub() yes.PerformClick())
+        f.EndInvoke(asked)
         Assert.Equal(0, Read(Function() f.BoxPos.Items.Count))
         Assert.Equal(0, New FileInfo(FilePath("PosFiles.txt")).Length)
     End Sub

@@ -58,12 +58,16 @@ Module Ui
     End Sub
 
     ' Waits for the computer's stones, with a time limit.
-    Sub WaitSteps(n As Integer, Optional seconds As Integer = 120)
-        Dim limit = Date.Now.AddSeconds(seconds)
-        Do Until cb19.Steps >= n
-            Assert.True(Date.Now < limit, "no stone " & n & " in time")
+    Sub WaitFor(done As Func(Of Boolean))
+        Dim limit = Date.Now.AddMinutes(2)
+        Do Until done()
+            Assert.True(Date.Now < limit, "the computer did not move in time")
             Thread.Sleep(50)
         Loop
+    End Sub
+
+    Sub WaitSteps(n As Integer)
+        WaitFor(Function() cb19.Steps >= n)
     End Sub
 
     ' Ends a game between the computers as a win does, then waits for the move in flight.

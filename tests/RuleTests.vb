@@ -1,0 +1,113 @@
+' The rules the jobs rest on: five in a row, the move record, the opening library, saved games and
+' the search.
+Public Class RuleTests
+
+    ' Puts count stones of the colour on Pos from (m, n), stepping by (dm, dn).
+    Private Shared Sub Line(m As Integer, n As Integer, dm As Integer, dn As Integer, count As Integer, color As Byte)
+        For k = 0 To count - 1
+            Pos(m + k * dm, n + k * dn) = color
+        Next
+    End Sub
+
+    <Fact>
+    Sub JudgeQueues_FiveOrMoreInAnyDirection()
+        Dim b As New ChessBoard
+        ' Across, down and both diagonals, each touching the board's edge.
+        For Each d In {({14, 10, 0, 1}), ({0, 0, 1, 0}), ({10, 10, 1, 1}), ({0, 14, 1, -1})}
+            ReDim Pos(14, 14)
+            Line(d(0), d(1), d(2), d(3), 5, 2)
+            Assert.True(b.JudgeQueues(d(0) + 2 * d(2), d(1) + 2 * d(3), 2))
+            Assert.False(b.JudgeQueues(d(0) + 2 * d(2), d(1) + 2 * d(3), 1))
+        Next
+        ReDim Pos(14, 14)
+        Line(7, 3, 0, 1, 4, 1)
+        Assert.False(b.JudgeQueues(7, 5, 1))
+        Pos(7, 7) = 2
+        Assert.False(b.JudgeQueues(7, 6, 1))
+        Pos(7, 7) = 1 : Pos(7, 8) = 1
+        Assert.True(b.JudgeQueues(7, 8, 1))
+        ' Cells that follow each other in number but wrap to the next row are no line.
+        ReDim Pos(14, 14)
+        Line(3, 12, 0, 1, 3, 1) : Line(4, 0, 0, 1, 2, 1)
+        Assert.False(b.JudgeQueues(3, 14, 1))
+        ReDim Pos(14, 14)
+    End Sub
+
+    <Fact>
+    Sub Steps_RecordTheCellsInOrder()
+        Dim b As New ChessBoard
+        b.RecSteps(ChessBoard.ToSteps(2, 7))
+        b.RecSteps(ChessBoard.ToSteps(14, 14))
+        Assert.Equal(2, b.Steps)
+        Assert.Equal(37, b.GetStepValue(0))
+        Assert.Equal(224, b.GetStepVals(1))
+    End Sub
+
+    <Fact>
+    Sub BestStepVal_TakesTheBestMeanAndNoFreeSlot()
+        Dim node As New LearnBest.NodeMsg With {.StepVal = New Byte(7) {}, .Score = New Short(7) {}, .PT = New UShort(7) {}}
+        Assert.Equal(-1, LearnBest.BestStepVal(node))
+        node.StepVal(1) = 40 : node.Score(1) = 30 : node.PT(1) = 3
+        node.StepVal(2) = 41 : node.Score(2) = 20 : node.PT(2) = 1
+        Assert.Equal(41, LearnBest.BestStepVal(node))
+    End Sub
+
+    <Fact>
+    Sub LearnBest_AGameWonAgainUpdatesItsRecordsInPlace()
+        Dim path = FilePath("weightW1")
+        Main()
+        ' White wins on row 14; the position after black's (0, 14) is learned with white's reply.
+        Dim whiteWins = {0, 14, 14, 10, 0, 12, 14, 11, 0, 10, 14, 12, 0, 8, 14, 13, 0, 6, 14, 14}
+        NewGame(False, False)
+        Play(whiteWins)
+        Dim length = New FileInfo(path).Length
+        NewGame(False, False)
+        Play(whiteWins)
+        Assert.Equal(length, New FileInfo(path).Length)
+        Dim zob = MyTable.IniZob Xor MyTable.lstZobTable(14).Empty Xor MyTable.lstZobTable(14).Black
+        Dim index = lstNodeW1.FindIndex(Function(x) x.Zob = zob)
+        Dim bytes = File.ReadAllBytes(path)
+        Assert.Equal(zob, BitConverter.ToInt64(bytes, 48 * index))
+        Assert.Equal(220, CInt(bytes(48 * index + 8)))
+        Assert.Equal(20, CInt(BitConverter.ToInt16(bytes, 48 * index + 16)))
+        Assert.Equal(2, CInt(BitConverter.ToUInt16(bytes, 48 * index + 32)))
+    End Sub
+
+    <Fact>
+    Sub PosFiles_ReadLatestFirstWithoutTheTrailingField()
+        File.WriteAllText(FilePath("PosFiles.txt"), vbCrLf & "A%1%2%" & vbCrLf & "B%3%")
+        Dim games = New PosFiles().ReadPosFiles()
+        Assert.Equal({"B", "3"}, CType(games(0), String()))
+        Assert.Equal({"A", "1", "2"}, CType(games(1), String()))
+    End Sub
+
+    <Fact>
+    Sub AttackToDeath_CompletesItsFourAndBlocksTheOthers()
+        Dim board(14, 14) As Byte
+        For n = 3 To 6
+            board(7, n) = 1
+        Next
+        board(0, 0) = 2 : board(0, 2) = 2 : board(0, 4) = 2
+        Dim best = AttackToDeath.ChooseOne(20, 4, 4, 1, board, False)(0)
+        Assert.Equal(7, best.k(0))
+        Assert.Contains(CInt(best.j(0)), {2, 7})
+        board(7, 2) = 2
+        best = AttackToDeath.ChooseOne(20, 4, 4, 2, board, False)(0)
+        Assert.Equal({7, 7}, {CInt(best.k(0)), CInt(best.j(0))})
+    End Sub
+
+    <Fact>
+    Sub Search_CompletesItsFourAndBlocksTheOthers()
+        Dim f = Main()
+        NewGame(False, False)
+        Play(7, 3, 0, 0, 7, 4, 0, 2, 7, 5, 0, 4, 7, 6, 0, 6)
+        Run(Sub() f.Button1.PerformClick())
+        WaitFor(Function() Not cb19.IsStart)
+        Assert.Equal(1, cb19.GameResult)
+        NewGame(False, False)
+        Play(7, 3, 7, 2, 7, 4, 0, 0, 7, 5, 0, 2, 7, 6)
+        Run(Sub() f.Button1.PerformClick())
+        WaitSteps(8)
+        Assert.Equal(2, Pos(7, 7))
+    End Sub
+End Class
