@@ -55,7 +55,6 @@ Public Class RuleTests
     <Fact>
     Sub LearnBest_AGameWonAgainUpdatesItsRecordsInPlace()
         Dim path = FilePath("weightW1")
-        Main()
         ' White wins on row 14; the position after black's (0, 14) is learned with white's reply.
         Dim whiteWins = {0, 14, 14, 10, 0, 12, 14, 11, 0, 10, 14, 12, 0, 8, 14, 13, 0, 6, 14, 14}
         NewGame(False, False)

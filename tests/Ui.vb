@@ -12,9 +12,9 @@ Module Ui
     Function Main() As Form1
         If form Is Nothing Then
             For Each f In {"PosFiles.txt", "weightB1", "weightW1"}
-                File.Delete(Path.Combine(Dir, f))
+                File.Delete(FilePath(f))
             Next
-            Using w As New BinaryWriter(File.Create(Path.Combine(Dir, "weightB1")))
+            Using w As New BinaryWriter(File.Create(FilePath("weightB1")))
                 w.Write(SeedZob) : w.Write(New Byte(39) {})
             End Using
             Dim shown As New ManualResetEventSlim
