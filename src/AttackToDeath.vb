@@ -309,9 +309,11 @@ Public Class AttackToDeath
 
     ''' <summary>
     ''' Backs values up from ply Caldeeps to ply 0. Siblings that share all earlier moves are
-    ''' reduced to one, and every ply keeps only what the side choosing there would pick.
+    ''' reduced to one, and every ply keeps only what the side choosing there would pick. With
+    ''' Caldeeps = 0 the list comes back unchanged.
     ''' </summary>
     Friend Shared Function Cut(lstBra1 As List(Of PcChess.Branch), Caldeeps As Byte)
+        If Caldeeps = 0 Then Return lstBra1
         Dim deep As Byte = Caldeeps
         Dim npt As New List(Of PcChess.Branch)
 

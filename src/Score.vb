@@ -812,7 +812,7 @@ a41_14:
 
                                     If abs + 3 <= d Then
                                         Dim dC As Byte = Pie(abs + 1).headJ - 1 - Pie(abs + 2).headJ - Pie(abs + 2).CB
-                                        If dC < Pie(abs + 1).R Then
+                                        If dC < Pie(abs + 2).R Then
                                         Else
                                             dC = 100
                                         End If
@@ -1042,7 +1042,6 @@ a41_14:
                 ElseIf (L + R) = 4 Then
                     OPLink(Score0, IsMeta, 0)
                     If i = 0 Then
-                        Link1W += 1
                         OPLink(Link1W, IsMeta, 1)
                     Else
                         OPLink(ELink1W, IsMeta, 1)
@@ -1056,7 +1055,6 @@ a41_14:
                         OPLink(Score0, IsMeta, conCB2Wall)
 
                         If i = 0 Then
-                            Link2W += 1
                             OPLink(Link2W, IsMeta, 1)
                         Else
                             OPLink(ELink2W, IsMeta, 1)
@@ -1526,10 +1524,10 @@ a41_14:
 
                             If L0 = 0 OrElse R0 = 0 Then
                                 LongScore = conD2CB3W
-                                OPLink(LongScore, IsMeta, 1)
+                                OPLink(Score0, IsMeta, LongScore)
                             Else
                                 LongScore = conD2CB3
-                                OPLink(LongScore, IsMeta, 1)
+                                OPLink(Score0, IsMeta, LongScore)
                             End If
 
                             If i = 0 Then

@@ -611,7 +611,7 @@ Public Class ScoreMeta
                             If M1 < lstOneScorePaiXing(K + 1).R Then
                                 If K + 3 <= J Then  '可以,是根号6长跳.  长跳优先,长跳相持续算第一个
                                     M2 = lstOneScorePaiXing(K + 1).headJ - 1 - lstOneScorePaiXing(K + 2).headJ - lstOneScorePaiXing(K + 2).CB
-                                    If M2 >= lstOneScorePaiXing(K + 1).R Then
+                                    If M2 >= lstOneScorePaiXing(K + 2).R Then
                                         M2 = 100
                                     End If
                                     If M1 < M2 OrElse (M1 = M2 AndAlso lstOneScorePaiXing(K).CB >= lstOneScorePaiXing(K + 2).CB) Then
@@ -645,8 +645,8 @@ Public Class ScoreMeta
             End If
 
             If Na IsNot Nothing AndAlso Na.Count > 1 Then
-                Dim t As Short = -9    ' -9,0,9
-                For t = -9 To 9
+                Dim t As Short = -10    ' -10,0,10
+                For t = -10 To 10
                     For M As Integer = Na.Count - 1 To 0 Step -1
                         If Na(M).headK - Na(M).headJ = t Then
                             ' Runs on one down-right diagonal share the same headK - headJ. Front

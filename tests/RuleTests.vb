@@ -93,6 +93,36 @@ Public Class RuleTests
         board(7, 2) = 2
         best = AttackToDeath.ChooseOne(20, 4, 4, 2, board, False)(0)
         Assert.Equal({7, 7}, {CInt(best.k(0)), CInt(best.j(0))})
+        ' A search of the root ply alone returns its best move.
+        Dim one(14, 14) As Byte
+        one(7, 7) = 1 : one(7, 8) = 2
+        best = Assert.Single(AttackToDeath.ChooseOne(0, 4, 4, 1, one, False))
+        Assert.Equal(0, one(best.k(0), best.j(0)))
+    End Sub
+
+    ' Scores colour 1 playing at (m, n), as the search does.
+    Private Shared Function Rate(board As Byte(,), m As Integer, n As Integer) As Long
+        Dim lstA As New List(Of Byte), lstB As New List(Of Byte), mx, mn As Long, kill As Boolean
+        Call New ScoreMeta().Score(lstA, lstB, 1, board, mx, mn, kill)
+        Return New Score().q(lstA, lstB, m, n, 1, board, 0, mx, mn).score
+    End Function
+
+    <Fact>
+    Sub Score_AShapeScoresAlikeOnBothDiagonals()
+        ' Along an up-right diagonal: two stones, a white stone, one stone, a gap, then the move.
+        Dim up(14, 14) As Byte, down(14, 14) As Byte
+        For Each p In {2, 3, 4, 5}
+            up(12 - p, 2 + p) = If(p = 4, 2, 1)
+            down(12 - p, 12 - p) = up(12 - p, 2 + p)
+        Next
+        Assert.Equal(Rate(up, 5, 9), Rate(down, 5, 5))
+    End Sub
+
+    <Fact>
+    Sub DisScore_TwoRunsTwoCellsApartScoreAsAThree()
+        Dim total As Long, c(35) As SByte
+        Score.DisScore(False, 1, 1, 0, 2, 2, 2, 0, total, c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7), c(8), c(9), c(10), c(11), c(12), c(13), c(14), c(15), c(16), c(17), c(18), c(19), c(20), c(21), c(22), c(23), c(24), c(25), c(26), c(27), c(28), c(29), c(30), c(31), c(32), c(33), c(34), c(35))
+        Assert.Equal(Score.conD2CB3, total)
     End Sub
 
     <Fact>
