@@ -60,61 +60,64 @@ Public Class Learn
             fs = New FileStream(Application.StartupPath & "weightW", FileMode.OpenOrCreate, IO.FileAccess.Write)
         End If
         Dim w As New BinaryWriter(fs)
+        Try
 
-        Dim FileNodeLen As Long
-        For Bfbw = 0 To lstNode(index).SP - 1
-            If cb19.GetStepValue(LearnStep) = lstNode(index).StepVal(Bfbw) Then
-                TempNode = lstNode(index)
-                ' PN and PT are UInt16, so a count past 65535 throws.
-                TempNode.PN += 1                        '增加修改节点的PN,访问次数加1。
-                TempNode.PT(Bfbw) += 1                  '增加策略节点的PT,访问次数加1。
-                ' Result 1 rewards black's moves and penalises white's, while 2 and 0 do the
-                ' opposite. Any other value only raises the counts.
-                If result = 1 Then      '当前局为黑棋胜，且当前步为黑棋步
-                    If LearnStep Mod 2 = 0 Then
-                        ' The Double reward is rounded back into the Short score, and a total
-                        ' outside the Short range throws.
-                        TempNode.Score(Bfbw) += (BehaveStep - DisStep / 10)
-                    Else    '当前局为黑棋胜，且当前步为白棋步
-                        TempNode.Score(Bfbw) -= (BehaveStep - DisStep / 10)
+            Dim FileNodeLen As Long
+            For Bfbw = 0 To lstNode(index).SP - 1
+                If cb19.GetStepValue(LearnStep) = lstNode(index).StepVal(Bfbw) Then
+                    TempNode = lstNode(index)
+                    ' PN and PT are UInt16, so a count past 65535 throws.
+                    TempNode.PN += 1                        '增加修改节点的PN,访问次数加1。
+                    TempNode.PT(Bfbw) += 1                  '增加策略节点的PT,访问次数加1。
+                    ' Result 1 rewards black's moves and penalises white's, while 2 and 0 do the
+                    ' opposite. Any other value only raises the counts.
+                    If result = 1 Then      '当前局为黑棋胜，且当前步为黑棋步
+                        If LearnStep Mod 2 = 0 Then
+                            ' The Double reward is rounded back into the Short score, and a total
+                            ' outside the Short range throws.
+                            TempNode.Score(Bfbw) += (BehaveStep - DisStep / 10)
+                        Else    '当前局为黑棋胜，且当前步为白棋步
+                            TempNode.Score(Bfbw) -= (BehaveStep - DisStep / 10)
+                        End If
+                    ElseIf result = 2 Or result = 0 Then                  '平局
+                        If LearnStep Mod 2 = 0 Then
+                            TempNode.Score(Bfbw) -= (BehaveStep - DisStep / 10)
+                        Else
+                            TempNode.Score(Bfbw) += (BehaveStep - DisStep / 10)
+                        End If
                     End If
-                ElseIf result = 2 Or result = 0 Then                  '平局
-                    If LearnStep Mod 2 = 0 Then
-                        TempNode.Score(Bfbw) -= (BehaveStep - DisStep / 10)
-                    Else
-                        TempNode.Score(Bfbw) += (BehaveStep - DisStep / 10)
-                    End If
+                    ' NodeMsg is a structure, so TempNode is a copy, and putting it back stores the
+                    ' new PN. The Score and PT arrays are already shared with the list entry.
+                    lstNode.RemoveAt(index)
+                    lstNode.Insert(index, TempNode)
+                    '将lstNodeB改变的值，直接修改weightB，不用保存到文件，节省时间
+                    For i As Long = 1 To index
+                        ' A record takes 11 + 5 * SP bytes: 8 for Zob, 2 for PN, 1 for SP, SP move
+                        ' bytes, then SP scores and SP counts of 2 bytes each. For example, SP 4 gives
+                        ' 31 bytes.
+                        FileNodeLen += 11 + lstNode(i - 1).SP * 5
+                    Next
+                    ' Seeking by summed sizes holds only while lstNode keeps file order and a stored
+                    ' node's SP never changes.
+                    w.BaseStream.Position = FileNodeLen
+                    w.Write(TempNode.Zob)
+                    w.Write(TempNode.PN)
+                    w.Write(TempNode.SP)
+                    w.Write(TempNode.StepVal)
+                    For Each Val As Short In TempNode.Score
+                        w.Write(Val)
+                    Next
+                    For Each Val As UShort In TempNode.PT
+                        w.Write(Val)
+                    Next
+
+                    Exit For
                 End If
-                ' NodeMsg is a structure, so TempNode is a copy, and putting it back stores the
-                ' new PN. The Score and PT arrays are already shared with the list entry.
-                lstNode.RemoveAt(index)
-                lstNode.Insert(index, TempNode)
-                '将lstNodeB改变的值，直接修改weightB，不用保存到文件，节省时间
-                For i As Long = 1 To index
-                    ' A record takes 11 + 5 * SP bytes: 8 for Zob, 2 for PN, 1 for SP, SP move
-                    ' bytes, then SP scores and SP counts of 2 bytes each. For example, SP 4 gives
-                    ' 31 bytes.
-                    FileNodeLen += 11 + lstNode(i - 1).SP * 5
-                Next
-                ' Seeking by summed sizes holds only while lstNode keeps file order and a stored
-                ' node's SP never changes.
-                w.BaseStream.Position = FileNodeLen
-                w.Write(TempNode.Zob)
-                w.Write(TempNode.PN)
-                w.Write(TempNode.SP)
-                w.Write(TempNode.StepVal)
-                For Each Val As Short In TempNode.Score
-                    w.Write(Val)
-                Next
-                For Each Val As UShort In TempNode.PT
-                    w.Write(Val)
-                Next
-
-                Exit For
-            End If
-        Next
-        w.Close()
-        fs.close()
+            Next
+        Finally
+            w.Close()
+            fs.close()
+        End Try
     End Sub
     ''' <summary>
     ''' Adds a node only when the played move is among the candidates in lstNodeVal at this step.

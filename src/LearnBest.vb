@@ -125,73 +125,77 @@ Public Class LearnBest
             fs = New FileStream(Application.StartupPath + "\weightW1", FileMode.OpenOrCreate, IO.FileAccess.Write)
         End If
         Dim w As New BinaryWriter(fs)
-        Dim TempNodeMsg As NodeMsg
+        Try
+            Dim TempNodeMsg As NodeMsg
 
-        TempNodeMsg = lstNode(index)
-        Dim bFind As Boolean
-        ' Result 1 rewards a move at an even index and penalises one at an odd index. Any other
-        ' result does the reverse.
-        For i As Integer = 0 To 7
-            If cb19.GetStepValue(LearnStep) = lstNode(index).StepVal(i) Then
-                'lstNode一个元素1000字节，却表示一个局面,2个字节记录次胜，前1个字节记录步数，后1个字节记录胜负（255胜，0负）
-                'Score是胜负之差，为正则这一步导致更多玩家输的局面
-                bFind = True
-                TempNodeMsg.PT(i) += 1                  '增加策略节点的PT,访问次数加1。输，赢时，只加1
-                If result = 1 Then      '当前局为AI胜
-                    If LearnStep Mod 2 = 0 Then    '当前步为白棋AI步
-                        TempNodeMsg.Score(i) += 10 '白棋AI赢，当前步为白棋AI步，加10
-                    Else    '当前局黑赢，且当前步为黑棋步
-                        TempNodeMsg.Score(i) -= 10
-                        ' A slot whose score falls to 0 or below is cleared, freeing it for
-                        ' another move.
-                        If TempNodeMsg.Score(i) <= 0 Then   '把局面经验该死的重新假如
-                            TempNodeMsg.Score(i) = 0
-                            TempNodeMsg.PT(i) = 0
-                            TempNodeMsg.StepVal(i) = 0
+            TempNodeMsg = lstNode(index)
+            Dim bFind As Boolean
+            ' Result 1 rewards a move at an even index and penalises one at an odd index. Any other
+            ' result does the reverse.
+            For i As Integer = 0 To 7
+                If cb19.GetStepValue(LearnStep) = lstNode(index).StepVal(i) Then
+                    'lstNode一个元素1000字节，却表示一个局面,2个字节记录次胜，前1个字节记录步数，后1个字节记录胜负（255胜，0负）
+                    'Score是胜负之差，为正则这一步导致更多玩家输的局面
+                    bFind = True
+                    TempNodeMsg.PT(i) += 1                  '增加策略节点的PT,访问次数加1。输，赢时，只加1
+                    If result = 1 Then      '当前局为AI胜
+                        If LearnStep Mod 2 = 0 Then    '当前步为白棋AI步
+                            TempNodeMsg.Score(i) += 10 '白棋AI赢，当前步为白棋AI步，加10
+                        Else    '当前局黑赢，且当前步为黑棋步
+                            TempNodeMsg.Score(i) -= 10
+                            ' A slot whose score falls to 0 or below is cleared, freeing it for
+                            ' another move.
+                            If TempNodeMsg.Score(i) <= 0 Then   '把局面经验该死的重新假如
+                                TempNodeMsg.Score(i) = 0
+                                TempNodeMsg.PT(i) = 0
+                                TempNodeMsg.StepVal(i) = 0
+                            End If
+                        End If
+                    ElseIf result <> 1 Then ' AI平局 0,或者AI无法辨别输赢 result:输，赢时，只加1，走第二步时，加2
+                        If LearnStep Mod 2 <> 0 Then
+                            TempNodeMsg.Score(i) += 10
+                        Else
+                            TempNodeMsg.Score(i) -= 10
+                            If TempNodeMsg.Score(i) <= 0 Then   '把局面经验该死的重新假如
+                                TempNodeMsg.Score(i) = 0
+                                TempNodeMsg.PT(i) = 0
+                                TempNodeMsg.StepVal(i) = 0
+                            End If
                         End If
                     End If
-                ElseIf result <> 1 Then ' AI平局 0,或者AI无法辨别输赢 result:输，赢时，只加1，走第二步时，加2
-                    If LearnStep Mod 2 <> 0 Then
-                        TempNodeMsg.Score(i) += 10
-                    Else
-                        TempNodeMsg.Score(i) -= 10
-                        If TempNodeMsg.Score(i) <= 0 Then   '把局面经验该死的重新假如
-                            TempNodeMsg.Score(i) = 0
-                            TempNodeMsg.PT(i) = 0
-                            TempNodeMsg.StepVal(i) = 0
-                        End If
-                    End If
-                End If
-            End If
-        Next
-        If bFind = False Then   '可能在该棋局中Zob找到了，但在该Zob节点下step下的所有几率加起来没有该节点的step
-            For j As Integer = 0 To 7
-                ' Free slots take the move with Score 10 and PT 1. With no free slot the move is
-                ' not recorded, though the node is still rewritten.
-                If TempNodeMsg.StepVal(j) = 0 Then   '把局面经验该死的重新假如
-                    TempNodeMsg.StepVal(j) = cb19.GetStepVals(LearnStep)
-                    TempNodeMsg.Score(j) = 10
-                    TempNodeMsg.PT(j) = 1%
                 End If
             Next
-        End If
-        lstNode.RemoveAt(index)
-        lstNode.Insert(index, TempNodeMsg)
-        ' Every record is exactly 48 bytes, so record index 3 starts at byte 144. This needs
-        ' lstNode to stay in file order.
-        Dim indexLen As Long = 48 * index
-        w.BaseStream.Position = indexLen
-        '48 = 8(zob64)+8个byte value+8个score(short)+8个PT(ushort)
-        w.Write(TempNodeMsg.Zob)
-        w.Write(TempNodeMsg.StepVal)
-        For Each Val As Short In TempNodeMsg.Score
-            w.Write(Val)
-        Next
-        For Each Val As UShort In TempNodeMsg.PT
-            w.Write(Val)
-        Next
-        w.Close()
-        fs.close()
+            If bFind = False Then   '可能在该棋局中Zob找到了，但在该Zob节点下step下的所有几率加起来没有该节点的step
+                For j As Integer = 0 To 7
+                    ' The first free slot takes the move with Score 10 and PT 1. With no free slot the
+                    ' move is not recorded, though the node is still rewritten.
+                    If TempNodeMsg.StepVal(j) = 0 Then   '把局面经验该死的重新假如
+                        TempNodeMsg.StepVal(j) = cb19.GetStepVals(LearnStep)
+                        TempNodeMsg.Score(j) = 10
+                        TempNodeMsg.PT(j) = 1%
+                        Exit For
+                    End If
+                Next
+            End If
+            lstNode.RemoveAt(index)
+            lstNode.Insert(index, TempNodeMsg)
+            ' Every record is exactly 48 bytes, so record index 3 starts at byte 144. This needs
+            ' lstNode to stay in file order.
+            Dim indexLen As Long = 48 * index
+            w.BaseStream.Position = indexLen
+            '48 = 8(zob64)+8个byte value+8个score(short)+8个PT(ushort)
+            w.Write(TempNodeMsg.Zob)
+            w.Write(TempNodeMsg.StepVal)
+            For Each Val As Short In TempNodeMsg.Score
+                w.Write(Val)
+            Next
+            For Each Val As UShort In TempNodeMsg.PT
+                w.Write(Val)
+            Next
+        Finally
+            w.Close()
+            fs.close()
+        End Try
 
     End Sub
     Private Shared Sub ExpandNodeMsg(ByRef lstNode As List(Of NodeMsg), ByVal result As Byte, ByVal ZobVal As Long, LearnStep As Byte)

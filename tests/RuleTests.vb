@@ -70,6 +70,10 @@ Public Class RuleTests
         Assert.Equal(220, CInt(bytes(48 * index + 8)))
         Assert.Equal(20, CInt(BitConverter.ToInt16(bytes, 48 * index + 16)))
         Assert.Equal(2, CInt(BitConverter.ToUInt16(bytes, 48 * index + 32)))
+        ' Another reply from the same position takes one free slot only.
+        NewGame(False, False)
+        Play(0, 14, 13, 10, 0, 12, 13, 11, 0, 10, 13, 12, 0, 8, 13, 13, 0, 6, 13, 14)
+        Assert.Equal(1, lstNodeW1(index).StepVal.Count(Function(v) v = 13 * 15 + 10))
     End Sub
 
     <Fact>
