@@ -37,7 +37,7 @@ Public Class Form1
         PcChess2.Strategy = -1
 
         ' A human left side may face a human or the computer. A computer left side plays the first
-        ' move itself and returns here, before btnStart is disabled.
+        ' move itself and leaves early, after disabling btnStart.
         If rdoMan1.Checked = True Then
             If rdoMan2.Checked = True Then
                 IsPCPKMode = False
@@ -53,6 +53,9 @@ Public Class Form1
             If rdoMan2.Checked = True Then
                 IsPCManMode = True
                 IsPCPKMode = False
+                ' The computer's first move comes through Chess_Click as its later ones do, and
+                ' hands the turn back to the human.
+                blnPCTurn = True
             ElseIf rdoPC2.Checked = True Then
                 IsPCPKMode = True
                 IsPCManMode = False
@@ -60,6 +63,7 @@ Public Class Form1
                 blnPC2Turn = True
             End If
             PcChess1.ComputerFirstChess()
+            btnStart.Enabled = False
             ' A sender that is not a Label makes Chess_Click take the move from PosM and PosN.
             Chess_Click(Nothing, Nothing)
             Exit Sub
@@ -284,12 +288,13 @@ Public Class Form1
                         cb19.blnTurn = Not cb19.blnTurn
                         '非vP模式为每次单击后置为真，vsP模式为每次单击后置为假
                         If IsPCManMode = True Then
-                            ' A human click hands the next move to the computer; the computer's
-                            ' own move hands it back.
+                            ' A human click hands the next move to the computer. A move the computer
+                            ' makes hands the turn on: its own back to the human, a suggested one
+                            ' (荐棋) to the computer.
                             If TypeOf (sender) Is Label Then
                                 blnPCTurn = True 'PC走
                             Else
-                                blnPCTurn = False
+                                blnPCTurn = Not blnPCTurn
                             End If
                         End If
                         Call NextChess()
@@ -320,6 +325,8 @@ Public Class Form1
             End If
         ElseIf IsPCManMode = True AndAlso blnPCTurn = True Then  'blnPCTurn=true为电脑执黑,blnPCTurn=false执白
             Text = "电脑在思考....."
+            ' The level is applied again, as a suggestion (荐棋) changes it.
+            If rdoPC1.Checked Then PC1Level() Else PC2Level()
             ' In human-versus-computer play, PcChess1 moves for black (blnTurn False) and PcChess2
             ' for white.
             If cb19.blnTurn = False Then
@@ -346,7 +353,7 @@ Public Class Form1
             Pos(m, n) = 2
         End If
         lblChess(i).BringToFront()
-        FormHandle.Text &= "轮到你走了www.52pojie.cn"
+        FormHandle.Text = "轮到你走了www.52pojie.cn"
         Dim e As New Thread(AddressOf BackGroundsound)
         e.Start()
     End Sub
@@ -358,8 +365,9 @@ Public Class Form1
         ' This drawing is not kept by Paint, so the next repaint of the form removes it.
         Dim myG As Graphics = FormHandle.CreateGraphics
         myG.Clear(Color.Gray)
-        Dim sb As New SolidBrush(Color.Red)
-        myG.DrawString(str1, New Font("宋体", 16), sb, 0, 400)
+        Dim sb As New SolidBrush(Color.Red), ft As New Font("宋体", 16)
+        myG.DrawString(str1, ft, sb, 0, 400)
+        ft.Dispose() : sb.Dispose() : myG.Dispose()
     End Sub
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         SuggestOneStep()  '为荐字步骤
@@ -367,13 +375,14 @@ Public Class Form1
 
     Private Shared Sub SuggestOneStep()
         Dim mytrd As Thread
-        ' These settings stay in effect until the next PC1Level or PC2Level call.
+        ' These settings stay in effect until the next PC1Level or PC2Level call, which the
+        ' computer's next turn makes.
         conCalDeeps = 20 '电脑思考深度
         conCalWidth = 6 ' 电脑思考宽度
-        If cb19.blnTurn = 1 Then
+        If cb19.blnTurn = False Then
             mytrd = New Thread(AddressOf PcChess1.ChooseOne)
             mytrd.Start()
-        Else 'False为执白
+        Else 'True为执白
             mytrd = New Thread(AddressOf PcChess2.ChooseOne)
             mytrd.Start()
         End If
@@ -381,6 +390,7 @@ Public Class Form1
 
     Private Sub BtnRegret_Click(sender As Object, e As EventArgs) Handles BtnRegret.Click
         Dim m, n As Short
+        If cb19.Steps < 1 Then Exit Sub
         m = Fix(cb19.GetStepValue(cb19.Steps - 1) / 15)
         n = cb19.GetStepValue(cb19.Steps - 1) Mod 15
         Pos(m, n) = 0

@@ -76,6 +76,7 @@ Public Class PcChess
     ''' </summary>
 #Enable Warning
     Sub ChooseOne()
+        Dim w As Byte = conCalWidth, d As Byte = conCalDeeps
         '记录历史走过的点
         If cb19.Steps <= 30 AndAlso cb19.Steps > 0 Then
             If cb19.Steps Mod 2 = 0 Then
@@ -101,9 +102,8 @@ Public Class PcChess
         End If
         IsPcThinking = True
         Dim lstbranch As New List(Of Branch), lstBra1 = New List(Of Branch), lstBraA As New List(Of Branch)
-        Dim w As Byte, d As Byte, dd As Byte, Z As Byte
+        Dim dd As Byte, Z As Byte
         Dim lstBra2 As List(Of Branch), cbd As Byte
-        w = conCalWidth : d = conCalDeeps
         mPos = CType(Pos.Clone, Byte(,))
         mPos1 = CType(Pos.Clone, Byte(,))
         lstBra2 = New List(Of Branch)
@@ -145,7 +145,8 @@ Public Class PcChess
         End If
 Restart:
         ' dd flips at every level after the first so levels alternate sides, while cbd keeps the
-        ' side to move.
+        ' side to move. Every start, a retry too, begins from the side to move.
+        dd = cbd
         For j As Byte = 0 To conCalDeeps Step 1 '一步
             If j > 0 Then
                 If dd = 1 Then
@@ -412,7 +413,7 @@ Finish:
         ' configured width and depth.
         conCalWidth = w : conCalDeeps = d '恢复
         IsPcThinking = False
-        Form1.Chess_Click(Nothing, Nothing)
+        FormHandle.Invoke(New MethodInvoker(Sub() FormHandle.Chess_Click(Nothing, Nothing)))
     End Sub
     ''' <summary>
     ''' 纯AI活动
@@ -496,7 +497,7 @@ Finish:
                         ' maxK and maxJ end as the lowest row and column, and minK and minJ as the
                         ' highest. The box is widened by three and clamped to 0-14, so rows 5 to 9
                         ' give 2 to 12.
-                        If minK = 100 Then minK = k : maxK = k : minJ = ii : maxJ = ii : Exit For
+                        If minK = 100 Then minK = k : maxK = k : minJ = ii : maxJ = ii : Continue For
                         If k < maxK Then
                             maxK = k
                         ElseIf k > minK Then

@@ -45,6 +45,10 @@ Public Class JobTests
         Click(7, 7)
         WaitSteps(2)
         Assert.Equal(1, Stones(2))
+        ' A suggested move for black is answered too, at the level picked.
+        Run(Sub() Main().Button1.PerformClick())
+        WaitSteps(4)
+        Assert.Equal(2, Stones(2))
         Assert.Equal(10, conCalDeeps)
     End Sub
 
@@ -63,9 +67,14 @@ Public Class JobTests
 
     <Fact>
     Sub ComputerAgainstComputer_BothSidesPlay()
+        Dim titles As New Concurrent.ConcurrentQueue(Of String)
+        Dim changed As EventHandler = Sub() titles.Enqueue(Main().Text)
+        Run(Sub() AddHandler Main().TextChanged, changed)
         NewGame(True, True)
         WaitSteps(4)
         StopComputers()
+        Run(Sub() RemoveHandler Main().TextChanged, changed)
+        Assert.Contains("电脑1在思考.....", titles)
         Assert.True(Stones(1) >= 2 AndAlso Stones(2) >= 2)
         Assert.InRange(Stones(1) - Stones(2), 0, 1)
     End Sub
@@ -93,6 +102,7 @@ Public Class JobTests
     <Fact>
     Sub Regret_TakesBackTheLastStone()
         NewGame(False, False)
+        Run(Sub() Main().BtnRegret.PerformClick())
         Play(7, 7, 8, 8)
         Run(Sub() Main().BtnRegret.PerformClick())
         Assert.Equal(0, Pos(8, 8))
@@ -209,5 +219,6 @@ Public Class JobTests
         Click(0, 0)
         WaitSteps(2)
         Assert.Equal(2, Pos(8, 0))
+        Assert.Equal(10, conCalDeeps)
     End Sub
 End Class
