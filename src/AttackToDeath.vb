@@ -160,7 +160,7 @@ Public Class AttackToDeath
                                                       For treeTime As Integer = 0 To 224
 
                                                           If cllkx(x, y) = 0 Then
-                                                              res = scoreAtk.q(lstBranchX, lstBranchY, x, y, z, cllkx, deep, xscore, yscore)
+                                                              res = scoreAtk.ScoreStep(lstBranchX, lstBranchY, x, y, z, cllkx, deep, xscore, yscore)
 
                                                               ' Attacking plies keep only moves of class 12 or
                                                               ' more. At the root, when no continued attack is
