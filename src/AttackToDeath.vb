@@ -52,15 +52,14 @@ Public Class AttackToDeath
             End If
 
             loopPar = Parallel.ForEach(AllBranch, Sub(node, state)
-                                                      Dim cllkx(14, 14) As Byte
                                                       ' Each task replays its branch's moves onto its own
                                                       ' copy of the board, so parallel nodes never write
                                                       ' into the shared position.
-                                                      cllkx = pos.Clone
+                                                      Dim pos1 As Byte(,) = pos.Clone
                                                       Dim calWidth1 As Byte
                                                       If deep > 0 Then
                                                           For i = 1 To deep
-                                                              cllkx(node.k(i - 1), node.j(i - 1)) = node.z(i - 1)
+                                                              pos1(node.k(i - 1), node.j(i - 1)) = node.z(i - 1)
                                                           Next
                                                           ' A branch whose previous ply is rated at or above
                                                           ' 27, or at or below 3, is not expanded. It is
@@ -149,7 +148,7 @@ Public Class AttackToDeath
 
                                                       ' Scored once per node on the replayed board, then
                                                       ' reused for every candidate point below.
-                                                      meta.Score(lstBranchX, lstBranchY, z, cllkx, xscore, yscore, IsHasA5X1)
+                                                      meta.Score(lstBranchX, lstBranchY, z, pos1, xscore, yscore, IsHasA5X1)
 
                                                       Dim scoreAtk As New ScoreAttack
                                                       Dim x As Byte = 0
@@ -159,8 +158,8 @@ Public Class AttackToDeath
                                                       ' running fastest.
                                                       For treeTime As Integer = 0 To 224
 
-                                                          If cllkx(x, y) = 0 Then
-                                                              res = scoreAtk.ScoreStep(lstBranchX, lstBranchY, x, y, z, cllkx, deep, xscore, yscore)
+                                                          If pos1(x, y) = 0 Then
+                                                              res = scoreAtk.ScoreStep(lstBranchX, lstBranchY, x, y, z, pos1, deep, xscore, yscore)
 
                                                               ' Attacking plies keep only moves of class 12 or
                                                               ' more. At the root, when no continued attack is

@@ -354,8 +354,8 @@ Public Class Form1
         End If
         lblChess(i).BringToFront()
         FormHandle.Text = "轮到你走了www.52pojie.cn"
-        Dim e As New Thread(AddressOf BackGroundsound)
-        e.Start()
+        Dim mytrd As New Thread(AddressOf BackGroundsound)
+        mytrd.Start()
     End Sub
     Friend Sub BackGroundsound()
         My.Computer.Audio.Play(My.Resources.Resource2.Stone, AudioPlayMode.Background)

@@ -103,7 +103,7 @@ Public Class PcChess
         IsPcThinking = True
         Dim lstbranch As New List(Of Branch), lstBra1 = New List(Of Branch), lstBraA As New List(Of Branch)
         Dim dd As Byte, Z As Byte
-        Dim lstBra2 As List(Of Branch), cbd As Byte
+        Dim lstBra2 As List(Of Branch), MyColor As Byte
         mPos = CType(Pos.Clone, Byte(,))
         mPos1 = CType(Pos.Clone, Byte(,))
         lstBra2 = New List(Of Branch)
@@ -112,20 +112,20 @@ Public Class PcChess
         Else
             dd = 2
         End If
-        cbd = dd
+        MyColor = dd
 
         ' Look for a forcing line of our own first, with class 12 or more counted as forcing. It
         ' is played only if the opponent, after our stone, has no forcing reply. Otherwise fall
         ' back to a defensive search of width 6 and depth 2.
-        lstBraA = AttackToDeath.ChooseOne(20, 4, 4, cbd, mPos, False)
+        lstBraA = AttackToDeath.ChooseOne(20, 4, 4, MyColor, mPos, False)
         If lstBraA(0).chessClass(0) >= 12 Then
             intShowScore = lstBraA(0).score(0)
             PosM = lstBraA(0).k(0) : PosN = lstBraA(0).j(0)
-            Dim cbd2 As Byte
-            If dd = 1 Then cbd2 = 2 Else cbd2 = 1
+            Dim EnemyColor As Byte
+            If dd = 1 Then EnemyColor = 2 Else EnemyColor = 1
             ' The stone is on mPos only for this check and is removed right after.
-            mPos(PosM, PosN) = cbd
-            Dim lstBra3 = AttackToDeath.ChooseOne(16, 4, 4, cbd2, mPos, True) '阻止别人下一步杀他
+            mPos(PosM, PosN) = MyColor
+            Dim lstBra3 = AttackToDeath.ChooseOne(16, 4, 4, EnemyColor, mPos, True) '阻止别人下一步杀他
             mPos(PosM, PosN) = 0
             If lstBra3(0).chessClass(0) >= 12 Then
                 conCalWidth = 6
@@ -144,9 +144,9 @@ Public Class PcChess
             End If
         End If
 Restart:
-        ' dd flips at every level after the first so levels alternate sides, while cbd keeps the
-        ' side to move. Every start, a retry too, begins from the side to move.
-        dd = cbd
+        ' dd flips at every level after the first so levels alternate sides, while MyColor keeps
+        ' the side to move. Every start, a retry too, begins from the side to move.
+        dd = MyColor
         For j As Byte = 0 To conCalDeeps Step 1 '一步
             If j > 0 Then
                 If dd = 1 Then
@@ -167,11 +167,11 @@ Restart:
                 lstbranch.Add(x1)
             End If
             lstBra1.AsParallel()
-            Dim cbc1 As ParallelLoopResult = New ParallelLoopResult
+            Dim loopPar As ParallelLoopResult = New ParallelLoopResult
             ' Copy of the loop counter for the lambda, so every task sees the level it was started
             ' for.
             Dim DeepClass As Byte = j
-            cbc1 = Parallel.ForEach(lstbranch.Cast(Of Branch), Sub(bra As Branch, state As ParallelLoopState)
+            loopPar = Parallel.ForEach(lstbranch.Cast(Of Branch), Sub(bra As Branch, state As ParallelLoopState)
                 If DeepClass > 0 Then
                     If bra.chessClass(DeepClass - 1) >= 27 OrElse bra.chessClass(DeepClass - 1) <= 3 Then
                         ' bra is a copy of the structure, so these grown arrays reach lstBra1 only
@@ -330,7 +330,7 @@ Restart:
                 End If
             End Sub)
             ' A stopped loop means the level-0 task already placed the chosen move in lstBra1(0).
-            If cbc1.IsCompleted = False Then
+            If loopPar.IsCompleted = False Then
                 intShowScore = lstBra1(0).score(0)
                 PosM = lstBra1(0).k(0)
                 PosN = lstBra1(0).j(0)
@@ -344,7 +344,7 @@ Restart:
             intShowScore = lstBra1(0).score(0)
             PosM = lstBra1(0).k(0) : PosN = lstBra1(0).j(0)
         End If
-        If cbd = 1 Then
+        If MyColor = 1 Then
             Z = 2
         Else
             Z = 1
@@ -355,27 +355,27 @@ Restart:
             ' 12 or more, else the first whose reply is below 25, else the top candidate.
             Dim lstBj2 = New List(Of Branch), lstBj3 As New List(Of Branch)
             lstBra1.AddRange(lstBra2)
-            For Each cbe As Branch In lstBra1
-                mPos(cbe.k(0), cbe.j(0)) = cbd
+            For Each candidate As Branch In lstBra1
+                mPos(candidate.k(0), candidate.j(0)) = MyColor
                 lstBj3 = AttackToDeath.ChooseOne(10, 2, 2, Z, mPos, True)  '阻止下一步杀
-                mPos(cbe.k(0), cbe.j(0)) = 0
+                mPos(candidate.k(0), candidate.j(0)) = 0
 
                 If lstBj3(0).chessClass(0) < 12 Then
                     FormHandle.invoke(New Wt1(Sub(x) FormHandle.Weituo1(x)), "恢复正常走子")
-                    PosM = cbe.k(0)
-                    PosN = cbe.j(0)
+                    PosM = candidate.k(0)
+                    PosN = candidate.j(0)
                     GoTo Finish
                 End If
                 ' Record our candidate's cell in the reply branch so the second pass can play it.
-                lstBj3(0).k(0) = cbe.k(0)
-                lstBj3(0).j(0) = cbe.j(0)
+                lstBj3(0).k(0) = candidate.k(0)
+                lstBj3(0).j(0) = candidate.j(0)
                 lstBj2.Add(lstBj3(0))
             Next
-            For Each cbf As Branch In lstBj2
-                If cbf.chessClass(0) >= 12 AndAlso cbf.chessClass(0) < 25 Then
+            For Each reply As Branch In lstBj2
+                If reply.chessClass(0) >= 12 AndAlso reply.chessClass(0) < 25 Then
                     FormHandle.invoke(New Wt1(Sub(x) FormHandle.Weituo1(x)), "还是极度危险")
-                    PosM = cbf.k(0)
-                    PosN = cbf.j(0)
+                    PosM = reply.k(0)
+                    PosN = reply.j(0)
                     GoTo Finish
                 End If
             Next
@@ -388,7 +388,7 @@ Weituo: If IsReTry = True Then GoTo Finish
 ' Check the chosen move against the opponent's threats. A class from 12 to 24, or 25 and up,
 ' restarts the search in retry mode at depth 0 and width 6.
 Norm:   FormHandle.invoke(New Wt1(Sub(x) FormHandle.Weituo1(x)), "正常走子")
-        mPos(PosM, PosN) = cbd
+        mPos(PosM, PosN) = MyColor
         lstBra2 = AttackToDeath.ChooseOne(16, 4, 4, Z, mPos, False)
         mPos(PosM, PosN) = 0
         If lstBra2(0).chessClass(0) >= 12 AndAlso lstBra2(0).chessClass(0) < 25 Then
