@@ -135,7 +135,7 @@ Public Class Form1
         btnStart.Enabled = True
         IsReplay = False
         MyZob = MyTable.IniZob
-        ReDim Pos(14, 14)
+        ReDim Pos(ChessBoard.mSize, ChessBoard.nSize)
     End Sub
 
     Private Sub btnReplay_Click(sender As Object, e As EventArgs) Handles btnReplay.Click
@@ -439,7 +439,7 @@ Public Class Form1
         cb19.blnTurn = False
         cb19.Steps = -1
         ' Clears the board state to all zeros before stepping through the loaded game.
-        ReDim Pos(14, 14)
+        ReDim Pos(ChessBoard.mSize, ChessBoard.nSize)
     End Sub
 
     Private Sub DelBtn_Click(sender As Object, e As EventArgs) Handles DelBtn.Click

@@ -48,7 +48,7 @@ Module Module2
     ''' <summary>
     ''' A 15 × 15 board. Its 225 squares match lblChess and the keys XORed in ZobTable.GetiniZob.
     ''' </summary>
-    Public Pos(14, 14) As Byte
+    Public Pos(ChessBoard.mSize, ChessBoard.nSize) As Byte
     Public lblChess(224) As MyLabel
     Public IsPcThinking As Boolean = False
     Public IsPCPKMode As Boolean, IsPCManMode As Boolean

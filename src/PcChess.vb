@@ -58,18 +58,16 @@ Public Class PcChess
     ''' 第一个子靠近别人，好研究AI
     ''' </summary>
     Sub ComputerFirstChess()
-        Dim intRandom As SByte, R As New Random, M, N As Byte, tempM, tempN As Byte
+        Dim intRandom As SByte, R As New Random, M, N As Byte
         Randomize()
         ' Values 0 to 7 map to rows and columns 6 to 8 around the centre. 8 is excluded, so (8, 8)
         ' is never picked. Example: 5 gives (7, 8).
         intRandom = R.Next(0, 8)
         M = intRandom \ 3
         N = intRandom Mod (3)
-        tempM = M + 6
-        tempN = N + 6
         Dim firstVal As Byte() = {1}
         lstNodeVal.Add(firstVal)
-        PosM = tempM : PosN = tempN
+        PosM = M + 6 : PosN = N + 6
     End Sub
     ''' <summary>
     ''' 电脑选择棋盘
@@ -198,8 +196,7 @@ Restart:
                 ' Each parallel task builds its own board from mPos1 by replaying the branch's
                 ' earlier moves. The class only replaces mPos1 at the start of ChooseOne, while
                 ' the threat checks write stones into mPos temporarily.
-                Dim pos1(14, 14) As Byte
-                pos1 = CType(mPos1.Clone, Byte(,))
+                Dim pos1 As Byte(,) = CType(mPos1.Clone, Byte(,))
                 If DeepClass > 0 Then
                     For c As Byte = 1 To DeepClass
                         pos1(bra.k(c - 1), bra.j(c - 1)) = bra.z(c - 1)

@@ -135,12 +135,12 @@ Public Class Score
         ' go to Link2D2, Link3D2 and Link2WD2. 15 and 16 go to link3D1_1W and link3D1_2W. 17 to 22
         ' go to link4D1_22WW, _22W, _22, _1W, _3W and Link4D1_13. lstElink has the same layout for
         ' the opponent.
-        LinkM = CType(lstLink.Item(0), SByte)
-        LinkMD1 = CType(lstLink.Item(1), SByte)
+        LinkM = lstLink.Item(0)
+        LinkMD1 = lstLink.Item(1)
 
 
-        LinkL = CType(lstLink.Item(2), SByte)
-        LinkR = CType(lstLink.Item(3), SByte)
+        LinkL = lstLink.Item(2)
+        LinkR = lstLink.Item(3)
 
         LinkS = lstLink.Item(4)
         LinkSD2 = lstLink.Item(5)
@@ -170,11 +170,11 @@ Public Class Score
         LinkU2S = lstLink.Item(22)
 
 
-        DLinkM = CType(lstElink.Item(0), SByte)
-        DLinkMD1 = CType(lstElink.Item(1), SByte)
+        DLinkM = lstElink.Item(0)
+        DLinkMD1 = lstElink.Item(1)
 
-        DLinkL = CType(lstElink.Item(2), SByte)
-        DLinkR = CType(lstElink.Item(3), SByte)
+        DLinkL = lstElink.Item(2)
+        DLinkR = lstElink.Item(3)
 
         DLinkS = lstElink.Item(4)
         DLinkSD2 = lstElink.Item(5)
@@ -1682,7 +1682,7 @@ a41_14:
                         ScoreMe += conD1CB4_22W
                         bytClass = 16
                     ElseIf Link4W >= 1 AndAlso Link1 - ULink1 = 3 AndAlso ScoreMe - UScoreMe >= 128 Then
-                        ScoreMe = CLng(ScoreMe + 100.0)
+                        ScoreMe += 100
                         bytClass = 16
                     ElseIf UElink1 - Elink1 >= 1 Then
                         bytClass = 16
