@@ -159,7 +159,7 @@ Public Class AttackToDeath
                                                       For treeTime As Integer = 0 To 224
 
                                                           If pos1(x, y) = 0 Then
-                                                              res = scoreAtk.ScoreStep(lstBranchX, lstBranchY, x, y, z, pos1, deep, xscore, yscore)
+                                                              res = scoreAtk.Score(lstBranchX, lstBranchY, x, y, z, pos1, deep, xscore, yscore)
 
                                                               ' Attacking plies keep only moves of class 12 or
                                                               ' more. At the root, when no continued attack is

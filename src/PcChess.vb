@@ -244,7 +244,7 @@ Restart:
                 Dim res As Score.Result
                 For cnt As Integer = 0 To 224
                     If pos1(mm, nn) = 0 Then
-                        res = s.ScoreStep(lstA, lstB, mm, nn, dd, pos1, DeepClass, maxScore, minScore)
+                        res = s.Score(lstA, lstB, mm, nn, dd, pos1, DeepClass, maxScore, minScore)
                         ' Slot width is scratch. Each scored cell overwrites it, and the bottom-up
                         ' swap pass moves it into place, so slots 0 to width-1 stay sorted. With
                         ' width 6 there are 7 slots and the best six survive.
@@ -447,7 +447,7 @@ Finish:
         Next
         For c As Integer = 0 To 224
             If mPos(i, j) = 0 Then
-                result = s.ScoreStep(lstA, lstB, i, j, Z, mPos, 0I, 0, 0)
+                result = s.Score(lstA, lstB, i, j, Z, mPos, 0I, 0, 0)
                 tempBranch.k = New SByte() {i}
                 tempBranch.j = New SByte() {j}
                 tempBranch.chessClass = New SByte() {result.ChessClass}

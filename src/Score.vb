@@ -112,7 +112,7 @@ Public Class Score
 
 
     'returns chessClass of the 1st level child node in enemy's perspective
-    Public Function ScoreStep(lstLink As List(Of Byte), lstElink As List(Of Byte), m0 As Short, n0 As Short, z As Byte, npos As Byte(,), deep As Byte, UScoreMe As Long, UScoreEnemy As Long) As Result
+    Public Function Score(lstLink As List(Of Byte), lstElink As List(Of Byte), m0 As Short, n0 As Short, z As Byte, npos As Byte(,), deep As Byte, UScoreMe As Long, UScoreEnemy As Long) As Result
 
         ' Evaluates placing colour z at (m0, n0) on the 15 by 15 board npos, where 0 is empty and
         ' 1 and 2 are the two colours.
@@ -1009,7 +1009,7 @@ a41_14:
 
     ''' <summary>
     ''' Scores one run. CB is the run length minus one, and L and R are its free space. The filter
-    ''' in ScoreStep guarantees L + R &gt;= 4 - CB, so the two branches of each case cover every run that
+    ''' in Score.Score guarantees L + R &gt;= 4 - CB, so the two branches of each case cover every run that
     ''' reaches it. More room than that minimum counts as open unless one side is 0. Exactly the
     ''' minimum leaves exactly five cells, so there is only one way to make five, and it is scored
     ''' as closed. i = 0 writes the Link side; any other value writes the ELink side.

@@ -108,7 +108,7 @@ Public Class RuleTests
     Private Shared Function Rate(board As Byte(,), m As Integer, n As Integer) As Long
         Dim lstA As New List(Of Byte), lstB As New List(Of Byte), mx, mn As Long, kill As Boolean
         Call New ScoreMeta().Score(lstA, lstB, 1, board, mx, mn, kill)
-        Return New Score().ScoreStep(lstA, lstB, m, n, 1, board, 0, mx, mn).score
+        Return New Score().Score(lstA, lstB, m, n, 1, board, 0, mx, mn).score
     End Function
 
     <Fact>
